@@ -758,13 +758,20 @@ Partial Public Class ExtComboBox
   Category("Data"),
   Bindable(True),
   Browsable(False)>
-  Public ReadOnly Property SelectedItemInfo As ItemInfo
+  Public Property SelectedItemInfo As ItemInfo
     Get
       Dim objItems As ObjectCollection = Items
       If objItems.Count = 0 Then Return Nothing
       Dim idx As Integer = MyBase.SelectedIndex
       Return If(idx = -1, Nothing, objItems(idx))
     End Get
+    Set(ByVal value As ItemInfo)
+      ' Selects the entry holding this ItemInfo. Nothing or an entry not in the list leaves the
+      ' selection unchanged.
+      If value Is Nothing Then Exit Property
+      Dim idx As Integer = MyBase.Items.IndexOf(value)
+      If idx > -1 Then MyBase.SelectedIndex = idx
+    End Set
   End Property
 
   ''' <summary>

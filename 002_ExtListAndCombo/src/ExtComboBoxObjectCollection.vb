@@ -99,9 +99,10 @@ Partial Public Class ExtComboBox
         Return ItemInfo(index).Value
       End Get
       Set(ByVal value As Object)
-        ' Replaces only the value inside the existing ItemInfo and keeps its image, font and
+        ' Replaces the entry with one holding the new value and keeps its image, font and
         ' colours.
-        Call Me.ItemInfo(index).SetObject(value)
+        Dim Old As ItemInfo = Me.ItemInfo(index)
+        Me.ItemInfo(index) = New ItemInfo(value, Old.Image, Old.Font, Old.Color, Old.BackColor)
       End Set
     End Property
 

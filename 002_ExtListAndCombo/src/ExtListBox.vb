@@ -17,7 +17,7 @@ Public Class ExtListBox : Inherits ListBox
     Public Sub New()
         'Initialize collection objects
         elbObjectCollection = New ObjectCollection(Me)
-        elbInitialListItems = New ItemInfoCollection(Me, Nothing)
+        elbInitialListItems = New ItemInfoCollection(Me)
         elbIntegerCollection = New IntegerCollection(Me)
         elbSelectedIndexCollection = New SelectedIndexCollection(Me)
         elbSelectedObjectCollection = New SelectedObjectCollection(Me)
@@ -209,7 +209,7 @@ Public Class ExtListBox : Inherits ListBox
                     ' caller's collection do not reach this list.
                     elbInitialListItems = New ItemInfoCollection(Me, value)
                 Else
-                    elbInitialListItems = New ItemInfoCollection(Me, Nothing)
+                    elbInitialListItems = New ItemInfoCollection(Me)
                 End If
 
                 'Record and set the default list items (if changed or not designing)
@@ -220,7 +220,7 @@ Public Class ExtListBox : Inherits ListBox
             End With
         End Set
     End Property
-    Private elbInitialListItems As New ItemInfoCollection(Me, Nothing)
+    Private elbInitialListItems As New ItemInfoCollection(Me)
 #End Region
 #Region "Extended properties"
     <Description("The items in the list box."), Category("Data"), Bindable(True), Browsable(False), ListBindable(False)> _
@@ -231,7 +231,7 @@ Public Class ExtListBox : Inherits ListBox
     End Property
     Private ReadOnly elbObjectCollection As ObjectCollection
     <Description("Item selected in list and its graphical data."), Category("Data"), Bindable(True), Browsable(False)> _
-    Public ReadOnly Property SelectedItemInfo() As ItemInfo
+    Public Property SelectedItemInfo() As ItemInfo
         Get
             With Items
 
@@ -245,6 +245,12 @@ Public Class ExtListBox : Inherits ListBox
 
             End With
         End Get
+        Set(ByVal value As ItemInfo)
+            'Select the item holding this ItemInfo; Nothing and items not in the list leave the selection
+            If value Is Nothing Then Exit Property
+            Dim index As Integer = MyBase.Items.IndexOf(value)
+            If index > -1 Then SelectedIndex = index
+        End Set
     End Property
     <Description("Item selected in list."), Category("Data"), Bindable(True), Browsable(False)> _
     Public Shadows Property SelectedItem() As Object
@@ -821,6 +827,9 @@ Public Class ExtListBox : Inherits ListBox
                 Return ItemInfo(index).Value
             End Get
             Set(ByVal value As Object)
+                'Replace the item with one holding the new value, keeping its image, font and colors
+                Dim Old As ItemInfo = ItemInfo(index)
+                ItemInfo(index) = New ItemInfo(value, Old.Image, Old.Font, Old.Color, Old.BackColor)
             End Set
         End Property
 

@@ -1,0 +1,27 @@
+''' <summary>
+''' Puts controls on a form of their own and shows it, as a program would, pumping its messages.
+''' </summary>
+Module Shown
+    Function ShowOnForm(ByVal ParamArray Controls() As Control) As Form
+        Dim Form As New Form With {.ClientSize = New Size(420, 320)}
+        Form.Controls.AddRange(Controls)
+        Form.Show()
+        Application.DoEvents()
+        Return Form
+    End Function
+
+    Function Render(ByVal Control As Control) As Bitmap
+        Application.DoEvents()
+        Dim Bitmap As New Bitmap(Control.Width, Control.Height)
+        Control.DrawToBitmap(Bitmap, New Rectangle(Point.Empty, Control.Size))
+        Return Bitmap
+    End Function
+
+    Function Filled(ByVal Color As Color, Optional ByVal Size As Integer = 8) As Bitmap
+        Dim Bitmap As New Bitmap(Size, Size)
+        Using g As Graphics = Graphics.FromImage(Bitmap)
+            g.Clear(Color)
+        End Using
+        Return Bitmap
+    End Function
+End Module
