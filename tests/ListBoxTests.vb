@@ -24,9 +24,18 @@ Public Class ListBoxTests
         End Function
     End Class
 
-    <Fact>
-    Public Sub L1_ItemsCarryTheirOwnLookWithDefaultsFromTheControl()
-        Dim elb As New ExtListBox With {.ForeColor = Color.Navy, .BackColor = Color.Ivory}
+    ''' <summary>
+    ''' The values of the items of either control.
+    ''' </summary>
+    Private Function Values(ByVal Control As Object) As Object()
+        Return CType(Control.Items.ToArray(), ItemInfo()).Select(Function(i) i.Value).ToArray()
+    End Function
+
+    <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
+    Public Sub L1_ItemsCarryTheirOwnLookWithDefaultsFromTheControl(ByVal Kind As Type)
+        Dim elb As Object = Activator.CreateInstance(Kind)
+        elb.ForeColor = Color.Navy
+        elb.BackColor = Color.Ivory
         Dim Red As Bitmap = Filled(Color.Red), Font As New Font(FontFamily.GenericSerif, 12)
         elb.DefaultImage = Filled(Color.Green)
         Using ShowOnForm(elb)
@@ -35,7 +44,7 @@ Public Class ListBoxTests
                 .Insert(0, "first")
                 .AddRange(New Object() {"b", "c"}, Red, New Font() {Font}, Color.Green, Nothing)
                 .AddRange(New ItemInfo() {New ItemInfo("d")})
-                Assert.Equal(New Object() {"first", "a", "b", "c", "d"}, .ToArray().Select(Function(i) i.Value))
+                Assert.Equal(New Object() {"first", "a", "b", "c", "d"}, Values(elb))
                 ' Unset attributes come from the control, given ones stay.
                 Assert.Equal(Color.Navy, .ItemInfo(0).Color)
                 Assert.Equal(Color.Ivory, .ItemInfo(0).BackColor)
@@ -54,7 +63,7 @@ Public Class ListBoxTests
                 Assert.False(.Contains("z"))
                 .Remove("b")
                 .RemoveAt(0)
-                Assert.Equal(New Object() {"a", "c", "d"}, .ToArray().Select(Function(i) i.Value))
+                Assert.Equal(New Object() {"a", "c", "d"}, Values(elb))
 
                 ' Item(i) replaces the value only; ItemInfo(i) replaces the whole item.
                 .Item(0) = "A"
@@ -65,10 +74,10 @@ Public Class ListBoxTests
                 Assert.Equal(Color.Pink, .ItemInfo(1).Color)
                 Assert.Equal(Color.Ivory, .ItemInfo(1).BackColor)
 
-                Dim Values(3) As Object, Infos(2) As ItemInfo
-                .CopyTo(Values, 1)
+                Dim Copied(3) As Object, Infos(2) As ItemInfo
+                .CopyTo(Copied, 1)
                 .CopyTo(Infos, 0)
-                Assert.Equal(New Object() {Nothing, "A", "C", "d"}, Values)
+                Assert.Equal(New Object() {Nothing, "A", "C", "d"}, Copied)
                 Assert.Same(.ItemInfo(2), Infos(2))
             End With
         End Using
@@ -143,9 +152,9 @@ Public Class ListBoxTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub L4_DataBindingWithMembersSelectedValueAndSorting()
-        Dim elb As New ExtListBox
+    <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
+    Public Sub L4_DataBindingWithMembersSelectedValueAndSorting(ByVal Kind As Type)
+        Dim elb As Object = Activator.CreateInstance(Kind)
         Dim People As New List(Of Person) From {New Person("Carol", 3), New Person("Alice", 1), New Person("Bob", 2)}
         Using ShowOnForm(elb)
             elb.DisplayMember = "Name"
@@ -162,7 +171,7 @@ Public Class ListBoxTests
             Assert.Equal(2, elb.SelectedValue)
 
             elb.Sorted = True
-            Assert.Equal(New String() {"Alice", "Bob", "Carol"}, elb.Items.ToArray().Select(Function(i) i.DisplayString))
+            Assert.Equal(New String() {"Alice", "Bob", "Carol"}, Values(elb).Select(Function(p) DirectCast(p, Person).Name))
             Assert.Same(People, elb.DataSource)
 
             Dim Source As New PeopleSource
@@ -176,7 +185,7 @@ Public Class ListBoxTests
             Assert.Equal("", elb.DisplayMember)
             elb.Items.Add("b")
             elb.Items.Add("a")
-            Assert.Equal(New Object() {"a", "b"}, elb.Items.ToArray().Select(Function(i) i.Value))
+            Assert.Equal(New Object() {"a", "b"}, Values(elb))
             ' Without the member on the item, the item itself is the value; no match clears.
             elb.SelectedIndex = 0
             elb.SelectedValue = "b"
@@ -186,9 +195,9 @@ Public Class ListBoxTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub L5_SearchFindsPrefixesExactTextAndInsertionPoints()
-        Dim elb As New ExtListBox
+    <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
+    Public Sub L5_SearchFindsPrefixesExactTextAndInsertionPoints(ByVal Kind As Type)
+        Dim elb As Object = Activator.CreateInstance(Kind)
         Using ShowOnForm(elb)
             elb.Items.AddRange(New Object() {"apple", "Banana", "cherry", "cherry pie"})
             Assert.Equal(2, elb.FindString("ch"))
@@ -228,6 +237,40 @@ Public Class ListBoxTests
             elb.InitialListItems = Nothing
             Assert.Equal(0, elb.Items.Count)
             Assert.Equal(0, elb.InitialListItems.Count)
+        End Using
+    End Sub
+    <Fact>
+    Public Sub L6_SelectionCollectionsAndTheCaretOfAMultiSelectList()
+        Dim elb As New ExtListBox With {.SelectionMode = SelectionMode.MultiExtended}
+        Dim Changes As Integer = 0
+        AddHandler elb.CaretIndexChanged, Sub() Changes += 1
+        Using ShowOnForm(elb)
+            elb.Items.AddRange(New Object() {"a", "b", "c", "d"})
+            elb.SelectedIndices.Add(1)
+            elb.SelectedItems.Add("d")
+            Assert.Equal(New Integer() {1, 3}, elb.SelectedIndices.ToArray())
+            Assert.Equal("d", elb.SelectedItems.Item(1))
+            Assert.Equal(1, elb.SelectedItems.IndexOf("d"))
+            Assert.Same(elb.Items.ItemInfo(3), elb.SelectedItems.ToArray()(1))
+            Assert.Equal("b", elb.SelectedItem)
+            Assert.Same(elb.Items.ItemInfo(1), elb.SelectedItemInfo)
+            Assert.Equal(3, elb.CaretIndex)
+            Assert.True(Changes > 0)
+
+            Dim Before As Integer = Changes
+            elb.CaretIndex = 2
+            Assert.Equal(2, elb.CaretIndex)
+            Assert.Equal(Before + 1, Changes)
+            Assert.Equal(New Integer() {1, 3}, elb.SelectedIndices.ToArray())
+            Assert.Throws(Of ArgumentOutOfRangeException)(Sub() elb.CaretIndex = 4)
+
+            elb.SelectedItems.Remove("b")
+            elb.SelectedItemInfo = elb.Items.ItemInfo(0)
+            Assert.True(elb.SelectedIndices.Contains(0))
+            elb.SelectedItemInfo = Nothing
+            Assert.True(elb.SelectedIndices.Contains(0))
+            elb.SelectedIndices.Clear()
+            Assert.Equal(0, elb.SelectedItems.Count)
         End Using
     End Sub
 End Class

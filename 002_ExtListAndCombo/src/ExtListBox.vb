@@ -724,6 +724,11 @@ Public Class ExtListBox : Inherits ListBox
                 Return BaseCollection.Count
             End Get
         End Property
+        Default Public ReadOnly Shadows Property Item(ByVal index As Integer) As Integer
+            Get
+                Return BaseCollection.Item(index)
+            End Get
+        End Property
         Public Shadows Sub Add(ByVal index As Integer)
             BaseCollection.Add(index)
         End Sub
