@@ -186,7 +186,7 @@ Friend Class frmListCollection
                 Dim Inc As Integer = If(sender Is btnMoveUp, -1, +1), SelInc As Integer = 0
                 With .Items
                     AreUpdatingList = True
-                    Dim CurrentII As ItemInfo = .Item(CurrentItemIndex), Count As Integer = .Count
+                    Dim CurrentII As ItemInfo = .ItemInfo(CurrentItemIndex), Count As Integer = .Count
                     ' The buttons are disabled at the ends of the list, so CurrentItemIndex + Inc
                     ' stays in range here.
                     Try 'remove it, and then add it at its new place in the list
@@ -271,9 +271,17 @@ Friend Class frmListCollection
 
     Private Sub pgItemTemplate_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles pgItemTemplate.Validating
         With pgItemTemplate
-            If .SelectedObject IsNot Nothing Then UpdateItemValue(DirectCast(.SelectedObject, ItemTemplate))
+            ' Only an edit the grid still holds is committed; otherwise its object is an unchanged
+            ' copy of the current value, and committing it would count as a change.
+            If .SelectedObject IsNot Nothing AndAlso IsGridEditPending() Then UpdateItemValue(DirectCast(.SelectedObject, ItemTemplate))
         End With
     End Sub
+
+    Private Function IsGridEditPending() As Boolean
+        Dim GridIT As ItemTemplate = DirectCast(pgItemTemplate.SelectedObject, ItemTemplate), CurrentIT As ItemTemplate = CustomTypeUndoStack.CurrentValue
+        Return GridIT.Value <> CurrentIT.Value OrElse GridIT.Image IsNot CurrentIT.Image OrElse Not Equals(GridIT.Font, CurrentIT.Font) _
+            OrElse GridIT.Color <> CurrentIT.Color OrElse GridIT.BackColor <> CurrentIT.BackColor
+    End Function
 
     Private Sub pgItemTemplate_SelectedGridItemChanged(ByVal sender As Object, ByVal e As SelectedGridItemChangedEventArgs) Handles pgItemTemplate.SelectedGridItemChanged
         ' False keeps the grid's object in place while the user moves between rows; only the
