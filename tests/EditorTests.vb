@@ -55,10 +55,6 @@ Public Class EditorTests
         GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Menu, New Object() {New ToolStripItemClickedEventArgs(Item)})
     End Sub
 
-    Private Function Values(ByVal List As ExtListBox) As Object()
-        Return List.Items.ToArray().Select(Function(i) i.Value).ToArray()
-    End Function
-
     <Fact>
     Public Sub L9_TheDialogEditsTheItemsAndOkReturnsThemAsANewCollection()
         Dim Target As New ExtListBox With {.Name = "Target", .ForeColor = Color.Navy}

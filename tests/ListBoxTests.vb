@@ -24,13 +24,6 @@ Public Class ListBoxTests
         End Function
     End Class
 
-    ''' <summary>
-    ''' The values of the items of either control.
-    ''' </summary>
-    Private Function Values(ByVal Control As Object) As Object()
-        Return CType(Control.Items.ToArray(), ItemInfo()).Select(Function(i) i.Value).ToArray()
-    End Function
-
     <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
     Public Sub L1_ItemsCarryTheirOwnLookWithDefaultsFromTheControl(ByVal Kind As Type)
         Dim elb As Object = Activator.CreateInstance(Kind)

@@ -24,4 +24,11 @@ Module Shown
         End Using
         Return Bitmap
     End Function
+
+    ''' <summary>
+    ''' The values of the items of either control.
+    ''' </summary>
+    Function Values(ByVal Control As Object) As Object()
+        Return CType(Control.Items.ToArray(), ItemInfo()).Select(Function(i) i.Value).ToArray()
+    End Function
 End Module
