@@ -72,6 +72,22 @@ Public Class AppTests
     End Sub
 
     <Fact>
+    Public Sub J4_MovingOverTheOpenListShowsItsMouseStatus()
+        Using Form As New frmTest
+            Form.Show()
+            Application.DoEvents()
+            With Form.ecbExtComboBox
+                .DroppedDown = True
+                Application.DoEvents()
+                SendAsMono(.DropDownHandle, &H200, IntPtr.Zero, New IntPtr(2 << 16 Or 5))
+                Assert.Contains("client coordinates: 5, 2", Form.lblDropDownListMouseStatus.Text)
+                Assert.EndsWith("hovering over this item: ""Item # 1 in this particular font style""", Form.lblDropDownListMouseStatus.Text)
+                .DroppedDown = False
+            End With
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J5_TheListBoxTipShowsTheCaretIndex()
         Using Form As New frmTest
             Form.Show()

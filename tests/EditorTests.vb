@@ -71,6 +71,14 @@ Public Class EditorTests
                         SetInGrid(.pgItemTemplate, "Color", Color.Red)
                         Assert.Equal(New Object() {"one", "three", "two"}, Values(.elbList))
                         Assert.Equal(Color.Red, .elbList.Items.ItemInfo(1).Color)
+                        ' A right-click on the grid's rows opens the dialog's own menu; Mono's grid menu
+                        ' would hold the test in its modal loop.
+                        Assert.Null(.pgItemTemplate.ContextMenu)
+                        Dim View As Control = CType(GetType(PropertyGrid).GetField("property_grid_view", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(.pgItemTemplate), Control)
+                        Dim At As Point = View.PointToScreen(New Point(10, 10))
+                        SendAsMono(View.Handle, &H7B, View.Handle, New IntPtr(At.Y << 16 Or At.X))
+                        Assert.True(.ctmItemTemplate.Visible)
+                        .ctmItemTemplate.Close()
                         .mnuUndo.PerformClick()
                         Assert.Equal(.elbList.ForeColor, .elbList.Items.ItemInfo(1).Color)
                         .mnuUndo.PerformClick()

@@ -31,4 +31,14 @@ Module Shown
     Function Values(ByVal Control As Object) As Object()
         Return CType(Control.Items.ToArray(), ItemInfo()).Select(Function(i) i.Value).ToArray()
     End Function
+
+    ''' <summary>
+    ''' Sends a message as Mono's message loop delivers it, to every NativeWindow on the handle.
+    ''' </summary>
+    Sub SendAsMono(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr)
+        Dim WinForms As Reflection.Assembly = GetType(Control).Assembly
+        Dim MsgType As Type = WinForms.GetType("System.Windows.Forms.Msg")
+        Dim Send = WinForms.GetType("System.Windows.Forms.XplatUI").GetMethod("SendMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static, Nothing, {GetType(IntPtr), MsgType, GetType(IntPtr), GetType(IntPtr)}, Nothing)
+        Send.Invoke(Nothing, New Object() {hWnd, [Enum].ToObject(MsgType, Msg), wParam, lParam})
+    End Sub
 End Module

@@ -219,6 +219,9 @@ Partial Public Class ExtComboBox
         ' Removing first keeps the handlers from being attached twice to the same control.
         RemoveHandler .HandleCreated, AddressOf HandleCreated
         AddHandler .HandleCreated, AddressOf HandleCreated
+        ' Mono has no list window while the list is closed and makes a new one at each drop-down.
+        RemoveHandler .DropDown, AddressOf HandleCreated
+        AddHandler .DropDown, AddressOf HandleCreated
         RemoveHandler .HandleDestroyed, AddressOf HandleDestroyed
         AddHandler .HandleDestroyed, AddressOf HandleDestroyed
       End With

@@ -11,6 +11,8 @@ Friend Class frmListCollection
         mnuMoveUp.ShortcutKeys = Keys.Up Or Keys.Alt
         ' Alt+Up and Alt+Down move the selected item through the list's context menu.
         mnuMoveDown.ShortcutKeys = Keys.Down Or Keys.Alt
+        ' Mono's PropertyGrid carries a ContextMenu of its own, which would win over ctmItemTemplate.
+        pgItemTemplate.ContextMenu = Nothing
 
         IsCollectionChanged = False
         Me.ItemInfoList = ItemInfoList
