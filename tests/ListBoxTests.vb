@@ -173,6 +173,19 @@ Public Class ListBoxTests
             Assert.Equal("Dan", elb.GetItemText(Source.People(0)))
             Assert.Throws(Of ArgumentException)(Sub() elb.DataSource = 5)
 
+            ' A member set after the source, and changed later, gives the drawn items' text, with
+            ' formatting off (ExtListBox) or on (ExtComboBox, as the designer sets it).
+            elb.DataSource = Nothing
+            elb.FormattingEnabled = Kind Is GetType(ExtComboBox)
+            elb.DataSource = People
+            Render(elb)
+            elb.DisplayMember = "Name"
+            Render(elb)
+            Assert.Equal("Carol", elb.GetItemText(People(0)))
+            elb.DisplayMember = "Id"
+            Render(elb)
+            Assert.Equal("3", elb.GetItemText(People(0)))
+
             elb.DataSource = Nothing
             Assert.Null(elb.DataSource)
             Assert.Equal("", elb.DisplayMember)

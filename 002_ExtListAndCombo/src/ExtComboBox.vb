@@ -575,8 +575,15 @@ Partial Public Class ExtComboBox
         ' GetNewDisplayMember is used only during the rebind.
         ecbDisplayMember = value
         ' Raised only on a real change, and after the suppression flag is cleared, so handlers
-        ' always see it.
-        If ecbDisplayMember <> previousDisplayMember Then OnDisplayMemberChanged(New EventArgs()) ' Per MSDN Info
+        ' always see it. Each item's cached text is dropped first, to be worked out again from the
+        ' new member, and the list is redrawn.
+        If ecbDisplayMember <> previousDisplayMember Then
+          For Each Info As ItemInfo In Me.Items.ToArray()
+            Info.DisplayString = Nothing
+          Next
+          Me.Invalidate()
+          OnDisplayMemberChanged(New EventArgs()) ' Per MSDN Info
+        End If
       End Try
     End Set
   End Property

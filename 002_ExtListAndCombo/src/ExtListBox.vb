@@ -91,8 +91,14 @@ Public Class ExtListBox : Inherits ListBox
                 'Save new value of display-member property
                 elbDisplayMember = value
 
-                'Notify of change if necessary
-                If elbDisplayMember <> oldDisplayMember Then OnDisplayMemberChanged(New EventArgs())
+                'Notify of change if necessary, after dropping each item's cached text (worked out again from the new member) and redrawing
+                If elbDisplayMember <> oldDisplayMember Then
+                    For Each Info As ItemInfo In Items.ToArray()
+                        Info.DisplayString = Nothing
+                    Next
+                    Invalidate()
+                    OnDisplayMemberChanged(New EventArgs())
+                End If
             End Try
         End Set
     End Property
