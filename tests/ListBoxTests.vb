@@ -198,6 +198,16 @@ Public Class ListBoxTests
             Assert.Equal(1, elb.SelectedIndex)
             elb.SelectedValue = "zz"
             Assert.Equal(-1, elb.SelectedIndex)
+
+            ' A sorted list sorts again by a member changed once the items exist; the combo's
+            ' selection follows its item.
+            elb.Items.Clear()
+            elb.DisplayMember = "Name"
+            elb.Items.AddRange(New Object() {New Person("Zoe", 1), New Person("Max", 3), New Person("Sue", 2)})
+            elb.SelectedIndex = 0
+            elb.DisplayMember = "Id"
+            Assert.Equal(New String() {"Zoe", "Sue", "Max"}, Values(elb).Select(Function(p) DirectCast(p, Person).Name))
+            If Kind Is GetType(ExtComboBox) Then Assert.Equal("Max", elb.SelectedItem.Name)
         End Using
     End Sub
 

@@ -530,6 +530,13 @@ Partial Public Class ExtComboBox
     Set(ByVal value As String)
       Dim previousDisplayMember As String = ecbDisplayMember
       ecbDisplayMember = GetNewDisplayMember(Me, value)
+      ' On a change, each item's cached text is dropped, to be worked out again from the new member,
+      ' before any re-sort below.
+      If value <> previousDisplayMember Then
+        For Each Info As ItemInfo In Me.Items.ToArray()
+          Info.DisplayString = Nothing
+        Next
+      End If
       ' The control is bound when ecbDataSource is set. It must be unbound and rebound so the base
       ' control re-reads the display text.
       Dim kludge As Boolean = ecbDataSource IsNot Nothing
@@ -575,12 +582,8 @@ Partial Public Class ExtComboBox
         ' GetNewDisplayMember is used only during the rebind.
         ecbDisplayMember = value
         ' Raised only on a real change, and after the suppression flag is cleared, so handlers
-        ' always see it. Each item's cached text is dropped first, to be worked out again from the
-        ' new member, and the list is redrawn.
+        ' always see it. The list is redrawn first.
         If ecbDisplayMember <> previousDisplayMember Then
-          For Each Info As ItemInfo In Me.Items.ToArray()
-            Info.DisplayString = Nothing
-          Next
           Me.Invalidate()
           OnDisplayMemberChanged(New EventArgs()) ' Per MSDN Info
         End If

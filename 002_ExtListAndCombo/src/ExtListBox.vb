@@ -46,6 +46,13 @@ Public Class ExtListBox : Inherits ListBox
             'Get new value of display-member property (after removing unsafe characters)
             elbDisplayMember = GetNewDisplayMember(Me, value)
 
+            'Drop each item's cached text on a change, so that it is worked out again from the new member, before any re-sort below
+            If value <> oldDisplayMember Then
+                For Each Info As ItemInfo In Items.ToArray()
+                    Info.DisplayString = Nothing
+                Next
+            End If
+
             'See if a data source was previously established
             Dim hadDataSource As Boolean = elbDataSource IsNot Nothing
 
@@ -91,11 +98,8 @@ Public Class ExtListBox : Inherits ListBox
                 'Save new value of display-member property
                 elbDisplayMember = value
 
-                'Notify of change if necessary, after dropping each item's cached text (worked out again from the new member) and redrawing
+                'Notify of change if necessary, after redrawing
                 If elbDisplayMember <> oldDisplayMember Then
-                    For Each Info As ItemInfo In Items.ToArray()
-                        Info.DisplayString = Nothing
-                    Next
                     Invalidate()
                     OnDisplayMemberChanged(New EventArgs())
                 End If

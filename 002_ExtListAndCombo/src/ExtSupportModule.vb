@@ -274,7 +274,7 @@ Module ExtSupportModule
 	End Sub
 
 	''' <summary>
-	''' A name is accepted only if the first item's type has a property by that name. An empty list
+	''' A name is accepted only if the type of the first item's value has a property by that name. An empty list
 	''' accepts any name unchecked. When no match is found, the current DisplayMember is kept.
 	''' </summary>
 	Friend Function GetNewDisplayMember(ByVal ExtControl As ListControl, _
@@ -299,11 +299,11 @@ Module ExtSupportModule
 			If TypeOf ExtControl Is ExtListBox Then
 				Dim el As ExtListBox = CType(ExtControl, ExtListBox)
 				If el.Items.Count = 0 Then Return TrialDisplayMember
-				ItemType = el.Items(0).GetType
+				ItemType = If(el.Items(0).Value, el.Items(0)).GetType
 			ElseIf TypeOf ExtControl Is ExtComboBox Then
 				Dim ec As ExtComboBox = CType(ExtControl, ExtComboBox)
 				If ec.Items.Count = 0 Then Return TrialDisplayMember
-				ItemType = ec.Items(0).GetType
+				ItemType = If(ec.Items(0).Value, ec.Items(0)).GetType
 			End If
 
 			' Search for new name
