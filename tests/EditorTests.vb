@@ -127,6 +127,12 @@ Public Class EditorTests
             Dim Editor As New ExtListEditor()
             Assert.Same(Original, Editor.EditValue(Nothing, New Host(Sub(Dialog)
                                                                          Dialog.btnAddItem.PerformClick()
+                                                                         ' Removing the first item puts the next one, now first, in the grid.
+                                                                         Dialog.elbList.SelectedIndex = 0
+                                                                         SetInGrid(Dialog.pgItemTemplate, "Value", "uno")
+                                                                         Dialog.btnRemoveItem.PerformClick()
+                                                                         Assert.Equal("", DirectCast(Dialog.pgItemTemplate.SelectedObject, ItemTemplate).Value)
+                                                                         Assert.False(Dialog.mnuUndo.Enabled)
                                                                          Dialog.btnCancel.PerformClick()
                                                                      End Sub), Original))
             Assert.Same(Original, Editor.EditValue(Nothing, New Host(Sub(Dialog) Dialog.btnOk.PerformClick()), Original))

@@ -192,8 +192,11 @@ Public Class ListBoxTests
             elb.Items.Add("b")
             elb.Items.Add("a")
             Assert.Equal(New Object() {"a", "b"}, Values(elb))
-            ' Without the member on the item, the item itself is the value; no match clears.
-            elb.SelectedIndex = 0
+            ' Without the member on the item, the item itself is the value, found with or without
+            ' a selection; no match clears.
+            Assert.Equal(-1, elb.SelectedIndex)
+            elb.SelectedValue = "a"
+            Assert.Equal(0, elb.SelectedIndex)
             elb.SelectedValue = "b"
             Assert.Equal(1, elb.SelectedIndex)
             elb.SelectedValue = "zz"
@@ -267,6 +270,7 @@ Public Class ListBoxTests
             Assert.Equal(New Integer() {1, 3}, elb.SelectedIndices.ToArray())
             Assert.Equal("d", elb.SelectedItems.Item(1))
             Assert.Equal(1, elb.SelectedItems.IndexOf("d"))
+            Assert.Equal(3, elb.SelectedIndices.ObjectCollectionIndexOf(1))
             Assert.Same(elb.Items.ItemInfo(3), elb.SelectedItems.ToArray()(1))
             Assert.Equal("b", elb.SelectedItem)
             Assert.Same(elb.Items.ItemInfo(1), elb.SelectedItemInfo)

@@ -313,6 +313,7 @@ Partial Public Class ExtComboBox
     ' ToString.
     If Not FormattingEnabled Then objItems(e.Index).DisplayString = (objItems(e.Index)).ToString
     Call ExtSupportModule.DrawImageAndText(e, objItems(e.Index), GetTextOffset(), ecbImageSize, ecbImagePadding, sf, ecbDisplayMode, ecbHighlightTextBrush, ecbHighlightBackgroundBrush, DesignMode)
+    sf.Dispose()
     objItems = Nothing
     Call MyBase.OnDrawItem(e)
   End Sub
@@ -366,6 +367,8 @@ Partial Public Class ExtComboBox
         Dim bmB As New Bitmap(ecbCustomButton, Me.ecbButtonSize) ' necessary to scale image
         Dim g As Graphics = Graphics.FromHwnd(m.HWnd)
         Call g.DrawImage(bmB, Me.ecbButtonRectangle)
+        g.Dispose()
+        bmB.Dispose()
       End If
     End If
   End Sub
@@ -634,10 +637,9 @@ Partial Public Class ExtComboBox
     End Get
     Set(ByVal value As Object)
       Dim objItems As ObjectCollection = Me.Items
-      ' The setter acts only when the list has entries and an item is already selected. Otherwise
-      ' it does nothing.
-      If objItems.Count > 0 AndAlso MyBase.SelectedIndex <> -1 Then
-        If value IsNot Nothing AndAlso value.Equals(GetSelectedValue(objItems(MyBase.SelectedIndex))) Then Exit Property
+      ' The setter acts only when the list has entries. Otherwise it does nothing.
+      If objItems.Count > 0 Then
+        If value IsNot Nothing AndAlso MyBase.SelectedIndex <> -1 AndAlso value.Equals(GetSelectedValue(objItems(MyBase.SelectedIndex))) Then Exit Property
         ' Nothing clears the selection only when formatting is enabled.
         If value Is Nothing AndAlso FormattingEnabled Then 'Let ExtListBox take care 
           MyBase.SelectedIndex = -1
@@ -974,8 +976,8 @@ Partial Public Class ExtComboBox
       Else ' any legal value will suffice
         ecbHorizontalExtent = value
       End If
-      ' Without the scrollbar or a handle the value is only stored. AssignHandleIfPossible applies
-      ' it when the handle is created.
+      ' Without a handle the value is only stored. AssignHandleIfPossible applies it when the
+      ' handle is created. Without the scrollbar the list's extent is cleared.
       If ecbHorizontalScrollbar AndAlso Me.IsHandleCreated Then
         Dim m As Integer = 0
         Dim objItems As ObjectCollection = Items
@@ -989,12 +991,15 @@ Partial Public Class ExtComboBox
             Dim me1 As New MeasureItemEventArgs(Me.CreateGraphics(), idx)
             Call Me.MeasureEntry(me1)
             If me1.ItemWidth > m Then m = me1.ItemWidth
+            me1.Graphics.Dispose()
           Next idx
         End If
         objItems = Nothing
         ' The message goes to the combo box window, which passes the extent on to its list.
         SendMessage(Me.Handle, CB_SETHORIZONTALEXTENT, m, 0)
         Refresh() ' not sure this is always necessary
+      ElseIf Me.IsHandleCreated Then
+        SendMessage(Me.Handle, CB_SETHORIZONTALEXTENT, 0, 0)
       End If
     End Set
   End Property
@@ -1457,6 +1462,7 @@ Partial Public Class ExtComboBox
     ' -1 leaves the height to the item in variable-height mode.
     Dim desiredHeight As Integer = If(Me.DrawMode = DrawMode.UseFixedHeight, ecbItemHeight, -1)
     Call ExtSupportModule.MeasureImageAndText(e, objItems(e.Index), GetTextOffset(), ecbImageSize, ecbImagePadding, desiredHeight, sf, ecbDisplayMode)
+    sf.Dispose()
     objItems = Nothing
   End Sub
 
@@ -1485,8 +1491,11 @@ Partial Public Class ExtComboBox
           ' The whole control is rendered and then cropped to the button rectangle. Without known
           ' button geometry the result is Nothing.
           Me.DrawToBitmap(ret, New Rectangle(New Point(0, 0), Me.Size)) ' hidden drop-down causes problems
-          ret = ret.Clone(ecbButtonRectangle, ret.PixelFormat)          ' trim out just the button
+          Using Whole As Bitmap = ret
+            ret = Whole.Clone(ecbButtonRectangle, Whole.PixelFormat)    ' trim out just the button
+          End Using
         Else
+          ret.Dispose()
           ret = Nothing
         End If
       Finally

@@ -148,8 +148,8 @@ Public Class ExtListBox : Inherits ListBox
         End Get
         Set(ByVal value As Object)
             With Items
-                If .Count = 0 OrElse SelectedIndex = -1 Then Exit Property
-                If value IsNot Nothing AndAlso value.Equals(GetSelectedValue(.ItemInfo(SelectedIndex))) Then Exit Property
+                If .Count = 0 Then Exit Property
+                If value IsNot Nothing AndAlso SelectedIndex > -1 AndAlso value.Equals(GetSelectedValue(.ItemInfo(SelectedIndex))) Then Exit Property
                 ' Nothing clears the selection only when formatting is enabled; otherwise Nothing
                 ' is ignored.
                 If value Is Nothing AndAlso FormattingEnabled Then
@@ -451,6 +451,7 @@ Public Class ExtListBox : Inherits ListBox
             'Set bounds and measure the images and text -- styling the text if set by the user
             MeasureImageAndText( _
                 e, .ItemInfo(e.Index), GetTextOffset(), elbImageSize, elbImagePadding, heightSetting, formatter, elbDisplayMode)
+            formatter.Dispose()
         End With
     End Sub
 #End Region
@@ -760,7 +761,7 @@ Public Class ExtListBox : Inherits ListBox
         Public Function ObjectCollectionIndexOf(ByVal index As Integer) As Integer
             'Get the index of the selected item (at a specific location in this collection that has already been identified) 
             'among the total item collection
-            Return elbExtListBox.Items.IndexOf(Me.Item(index))
+            Return Me.Item(index)
         End Function
         Public Shadows Function ToArray() As Integer()
             'Get array of all index parameters for the list items
@@ -1217,6 +1218,7 @@ Public Class ExtListBox : Inherits ListBox
                             Dim e As New MeasureItemEventArgs(CreateGraphics, i)
                             MeasureEntry(e)
                             If e.ItemWidth > Width Then Width = e.ItemWidth
+                            e.Graphics.Dispose()
                         Next
                     End If
 
@@ -1390,6 +1392,7 @@ Public Class ExtListBox : Inherits ListBox
             DrawImageAndText( _
                 e, .ItemInfo(e.Index), GetTextOffset, elbImageSize, elbImagePadding, _
                 formatter, elbDisplayMode, elbHighlightTextBrush, elbHighlightBackgroundBrush, DesignMode)
+            formatter.Dispose()
         End With
 
         'Call base handler

@@ -263,12 +263,19 @@ Module ExtSupportModule
 
 				' Draw rectangle
 				g.DrawRectangle(Pen, RectFill)
+				Pen.Dispose()
 
 			Else
 				' Without focus the border is redrawn in the background color, which erases a
 				' focus frame left from an earlier draw.
-				g.DrawRectangle(New Pen(BackBrush.Color), RectFill)
+				Using BorderPen As New Pen(BackBrush.Color)
+					g.DrawRectangle(BorderPen, RectFill)
+				End Using
 			End If
+
+			' The brushes made above for an unselected item are released; the highlight brushes
+			' belong to the control.
+			If Not Selected Then BackBrush.Dispose() : TextBrush.Dispose()
 		End With
 
 	End Sub
@@ -319,7 +326,7 @@ Module ExtSupportModule
 			Try
 				' Retried with DeclaredOnly after an ambiguous match. A second ambiguity keeps the
 				' current member.
-				PropertyInfo = ItemType.GetProperty(TrialDisplayMember, Reflection.BindingFlags.DeclaredOnly)
+				PropertyInfo = ItemType.GetProperty(TrialDisplayMember, Reflection.BindingFlags.DeclaredOnly Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
 
 				' New property found. Set ExtControl.DisplayMember to the new name
 				If Not PropertyInfo Is Nothing Then Return TrialDisplayMember
@@ -537,7 +544,7 @@ Module ExtSupportModule
 
 			Catch ex As Reflection.AmbiguousMatchException
 				Try
-					Found = .Value.GetType.GetProperty(ValueMember, Reflection.BindingFlags.DeclaredOnly)
+					Found = .Value.GetType.GetProperty(ValueMember, Reflection.BindingFlags.DeclaredOnly Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
 
 					If Not Found Is Nothing Then
 						Return Found.GetValue(.Value, Nothing)

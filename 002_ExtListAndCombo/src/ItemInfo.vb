@@ -196,7 +196,7 @@ Imports System.Windows.Forms
                 End If
             Catch amEx As Reflection.AmbiguousMatchException
                 Try
-                    Prop = .Value.GetType.GetProperty(DisplayMember, Reflection.BindingFlags.DeclaredOnly)
+                    Prop = .Value.GetType.GetProperty(DisplayMember, Reflection.BindingFlags.DeclaredOnly Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
                     If Prop IsNot Nothing Then
                         Return Prop.GetValue(.Value, Nothing).ToString
                     Else

@@ -165,9 +165,10 @@ Friend Class frmListCollection
                     IsSelectionChanged = False
 
                     ' The item above is normally selected (removing index 3 selects 2). Removing
-                    ' the first item keeps index 0, which is now the next item; removing the only
-                    ' item leaves -1.
-                    If CurrentItemIndex = 0 AndAlso .Count > 0 Then SelInc = 0
+                    ' the first item selects index 0, which is now the next item, so CurrentItemIndex
+                    ' is cleared for SetControls to load it with its own undo stack; removing the
+                    ' only item leaves -1.
+                    If CurrentItemIndex = 0 AndAlso SelInc = -1 AndAlso .Count > 0 Then CurrentItemIndex = -1 : SelInc = 1
                 End With
                 .SelectedIndex = CurrentItemIndex + SelInc
                 If IsSelectionChanged = True Then
