@@ -73,6 +73,8 @@ Public Class frmTest
 
 			If .DropDownStyle = ComboBoxStyle.Simple Then Exit Sub
 			' Won't occur unless directly modified in frmTest; VB won't let you while designing!  Designer code "fixes" or removes DropDownStyle.Simple in Form Designer.vb.
+			' Each image made here is a new bitmap, so the one it replaces is released.
+			Dim OldPreview As Image = pbxDropDownButton.Image, OldButton As Bitmap = .CustomDropDownButton
 			If chkDropDownButton.Checked Then
 				.CustomDropDownButton = CType(imglstExtComboBoxImages.Images("Custom Drop-Down Button"), Bitmap)
 				' Scaled so the preview has the drop-down button's size.
@@ -81,6 +83,8 @@ Public Class frmTest
 				.CustomDropDownButton = Nothing
 				pbxDropDownButton.Image = .DefaultDropDownButton
 			End If
+			If OldPreview IsNot Nothing Then OldPreview.Dispose()
+			If OldButton IsNot Nothing Then OldButton.Dispose()
 
 		End With
 
@@ -157,7 +161,7 @@ Public Sub ShowExtComboBoxTooltip(ecb As ExtComboBox, tltp As ToolTip, Text As S
 				tP = .DropDownRectangle(False)
 				ClientZoneX = tP.X
 				' While dropped down, Y is shifted by the box height, since the tooltip is placed
-				' relative to the combo box itself.
+				' relative to the combo box itself; the hit test and tP take the list's own point.
 				ClientZoneY = .Height + tP.Y
 			Else
 				tP = .ClientRectangle
@@ -179,14 +183,14 @@ Public Sub ShowExtComboBoxTooltip(ecb As ExtComboBox, tltp As ToolTip, Text As S
 				If x1 = OldX AndAlso y1 = OldY AndAlso Not AreForcingRedraw Then Exit Sub
 				' OldSelectedIndex then holds the item under the point rather than the selection,
 				' so a later call sees a change whenever the selection differs from it.
-				OldSelectedIndex = .IndexFromDropDownPoint(x1, y1, True)
+				OldSelectedIndex = .IndexFromDropDownPoint(x1 - ClientZoneX, y1 - ClientZoneY, True)
 			End If
 
 			tltp.Hide(ecb)
 
 			' Shown only inside the current rectangle or over an item, 3 pixels plus half the
 			' cursor height below the point, for 5000 ms.
-			If tP.Contains(x1, y1) OrElse OldSelectedIndex > -1 Then tltp.Show(Text, ecb, x1, y1 + 3 + ecb.Cursor.Size.Height \ 2, 5000)
+			If tP.Contains(x1 - ClientZoneX, y1 - ClientZoneY) OrElse OldSelectedIndex > -1 Then tltp.Show(Text, ecb, x1, y1 + 3 + ecb.Cursor.Size.Height \ 2, 5000)
 
 			OldX = x1
 			OldY = y1
