@@ -459,7 +459,7 @@ Partial Public Class ExtComboBox
 
 #End Region
 
-#Region "Winform - Private Data Team Property"
+#Region "Winform - Private Data Members"
 
 
   Private ecbDataSource As Object = Nothing
@@ -542,7 +542,7 @@ Partial Public Class ExtComboBox
       End If
       ' The control is bound when ecbDataSource is set. It must be unbound and rebound so the base
       ' control re-reads the display text.
-      Dim kludge As Boolean = ecbDataSource IsNot Nothing
+      Dim hadDataSource As Boolean = ecbDataSource IsNot Nothing
       Try
         ' Only when the list has items and the DisplayMember is changing
         If Me.Items.Count > 0 Then
@@ -552,7 +552,7 @@ Partial Public Class ExtComboBox
             ' If DataSource is set, then reset the data source..
             Dim previousItem As Object = Me.SelectedItem
             Dim objItems As ObjectCollection = Me.Items
-            If kludge Then
+            If hadDataSource Then
               MyBase.DataSource = Nothing
             End If
             ' Toggling Sorted off and on makes the base control sort again by the new display
@@ -561,7 +561,7 @@ Partial Public Class ExtComboBox
               MyBase.Sorted = False
               MyBase.Sorted = True ' force re-sort
             End If
-            If kludge Then
+            If hadDataSource Then
               ' Rebinding to a fresh ItemInfo array (same BindingContext) forces the base control
               ' to re-read its entries and reset SelectedItem.
               MyBase.DataSource = objItems.ToArray() ' reset datasource (with same BindingContext) to force control to re-read ListItems and reset SelectedItem
@@ -577,7 +577,7 @@ Partial Public Class ExtComboBox
       Finally
         ' If rebinding did not complete, the base source is Nothing. Clearing ecbDataSource then
         ' keeps DataSource consistent with the base state.
-        If MyBase.DataSource Is Nothing AndAlso kludge Then
+        If MyBase.DataSource Is Nothing AndAlso hadDataSource Then
           ecbDataSource = Nothing
         End If
         ecbSettingDisplayMember = False
@@ -988,10 +988,10 @@ Partial Public Class ExtComboBox
         Else ' automatic (max width) 
           ' Example: entries measuring 80, 142 and 95 pixels wide give an extent of 142.
           For idx As Integer = 0 To Items.Count - 1
-            Dim me1 As New MeasureItemEventArgs(Me.CreateGraphics(), idx)
-            Call Me.MeasureEntry(me1)
-            If me1.ItemWidth > m Then m = me1.ItemWidth
-            me1.Graphics.Dispose()
+            Dim e As New MeasureItemEventArgs(Me.CreateGraphics(), idx)
+            Call Me.MeasureEntry(e)
+            If e.ItemWidth > m Then m = e.ItemWidth
+            e.Graphics.Dispose()
           Next idx
         End If
         objItems = Nothing

@@ -1009,23 +1009,23 @@ Public Class ExtListBox : Inherits ListBox
                 PixelDrawer.PageUnit = GraphicsUnit.Pixel
 
                 'Get dimensions
-                Const AverageWidth As Single = 224
+                Const MeasuredCharCount As Single = 224
                 Dim Size As SizeF = PixelDrawer.MeasureString(" ", elbExtListBox.Font)
-                Dim x As Integer, Cximchar As Single, Cyimchar As Single
-                Cximchar = Size.Width
-                Cyimchar = Size.Height
+                Dim x As Integer, TotalCharWidth As Single, CharHeight As Single
+                TotalCharWidth = Size.Width
+                CharHeight = Size.Height
 
                 For x = 33 To 255
-                    Cximchar += PixelDrawer.MeasureString(Chr(x), elbExtListBox.Font).Width
+                    TotalCharWidth += PixelDrawer.MeasureString(Chr(x), elbExtListBox.Font).Width
                 Next
 
-                ' AverageWidth is 224 because that is how many characters were measured: the space
-                ' plus codes 33 to 255. Dialog units are a quarter of the average character width
-                ' across and an eighth of the character height down. Example: a total width of
-                ' 1568 px gives an average of 7 px, so one horizontal dialog unit is 1.75 px.
-                Dim AveCharWidth As Single = Cximchar / AverageWidth
+                ' The 224 characters measured are the space plus codes 33 to 255. Dialog units are a
+                ' quarter of the average character width across and an eighth of the character
+                ' height down. Example: a total width of 1568 px gives an average of 7 px, so one
+                ' horizontal dialog unit is 1.75 px.
+                Dim AveCharWidth As Single = TotalCharWidth / MeasuredCharCount
                 Dim xDialogUnit As Single = AveCharWidth / 4
-                Dim yDialogUnit As Single = Cyimchar / 8
+                Dim yDialogUnit As Single = CharHeight / 8
 
                 'Return value
                 Return New SizeF(xDialogUnit, yDialogUnit)

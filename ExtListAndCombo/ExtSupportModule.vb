@@ -117,7 +117,7 @@ Module ExtSupportModule
 		' Set text offset if this item cannot display both text and image
 		' TextOffset = -1 indicates that the control should be auto-sized
 		Dim ItemWidth As Integer = TextOffset
-		Dim ItemHeight1 As Integer = 0
+		Dim MeasuredHeight As Integer = 0
 
 		' Add image size to item width and height
 		If (DisplayMode And DisplayMode.ShowImage) = DisplayMode.ShowImage Then
@@ -127,7 +127,7 @@ Module ExtSupportModule
 
 			If TextOffset < 0 Then ItemWidth = ImageSize.Width + ImagePadding.Left + ImagePadding.Right
 
-			ItemHeight1 = ImageSize.Height + ImagePadding.Top + ImagePadding.Bottom
+			MeasuredHeight = ImageSize.Height + ImagePadding.Top + ImagePadding.Bottom
 		End If
 
 		' Add text size to width and height
@@ -137,16 +137,16 @@ Module ExtSupportModule
 				ItemInfo.Font, New PointF(0, 0), StringFormat))
 
 			ItemWidth += TextSize.Width
-			ItemHeight1 = Math.Max(ItemHeight1, TextSize.Height)
+			MeasuredHeight = Math.Max(MeasuredHeight, TextSize.Height)
 		End If
 
 		' Overwrite height if ItemHeight > -1
-		If ItemHeight > -1 Then ItemHeight1 = ItemHeight
+		If ItemHeight > -1 Then MeasuredHeight = ItemHeight
 
 		' Set ItemWidth and ItemHeight
 		With e
 			.ItemWidth = ItemWidth
-			.ItemHeight = ItemHeight1
+			.ItemHeight = MeasuredHeight
 		End With
 
 	End Sub
