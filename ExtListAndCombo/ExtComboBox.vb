@@ -914,7 +914,7 @@ Partial Public Class ExtComboBox
     Set(ByVal value As Integer)
       ' The range is 0 to 255 inclusive. Out-of-range values throw before the base control is
       ' touched.
-      If value < 0 OrElse value > Byte.MaxValue Then Throw New ArgumentOutOfRangeException("ItemHeight must be from 0 to " & Byte.MaxValue.ToString & "!")
+      If value < 0 OrElse value > MaxItemHeight Then Throw New ArgumentOutOfRangeException("ItemHeight must be from 0 to " & MaxItemHeight.ToString & "!")
       MyBase.ItemHeight = value
       Call Me.CheckForNewItemHeight()
     End Set

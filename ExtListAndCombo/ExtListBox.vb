@@ -1296,8 +1296,8 @@ Public Class ExtListBox : Inherits ListBox
         End Get
         Set(ByVal value As Integer)
             'Verify that input is within valid range
-            If value < 0 OrElse value > 255 Then _
-                Throw New ArgumentOutOfRangeException("ItemHeight must be from 0 to " & 255.ToString & "!")
+            If value < 0 OrElse value > MaxItemHeight Then _
+                Throw New ArgumentOutOfRangeException("ItemHeight must be from 0 to " & MaxItemHeight.ToString & "!")
 
             MyBase.ItemHeight = value
 

@@ -76,7 +76,7 @@ Public Class frmTest
 			' Each image made here is a new bitmap, so the one it replaces is released.
 			Dim OldPreview As Image = pbxDropDownButton.Image, OldButton As Bitmap = .CustomDropDownButton
 			If chkDropDownButton.Checked Then
-				.CustomDropDownButton = CType(imglstExtComboBoxImages.Images("Custom Drop-Down Button"), Bitmap)
+				.CustomDropDownButton = CType(imglstExtComboBoxImages.Images(AlternateButton), Bitmap)
 				' Scaled so the preview has the drop-down button's size.
 				pbxDropDownButton.Image = New Bitmap(.CustomDropDownButton, .DropDownButtonSize)
 			Else
@@ -190,7 +190,7 @@ Public Sub ShowExtComboBoxTooltip(ecb As ExtComboBox, tltp As ToolTip, Text As S
 
 			' Shown only inside the current rectangle or over an item, 3 pixels plus half the
 			' cursor height below the point, for 5000 ms.
-			If tP.Contains(x1 - ClientZoneX, y1 - ClientZoneY) OrElse OldSelectedIndex > -1 Then tltp.Show(Text, ecb, x1, y1 + 3 + ecb.Cursor.Size.Height \ 2, 5000)
+			If tP.Contains(x1 - ClientZoneX, y1 - ClientZoneY) OrElse OldSelectedIndex > -1 Then tltp.Show(Text, ecb, x1, y1 + 3 + ecb.Cursor.Size.Height \ 2, TooltipDuration)
 
 			OldX = x1
 			OldY = y1
