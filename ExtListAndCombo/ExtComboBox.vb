@@ -311,10 +311,9 @@ Partial Public Class ExtComboBox
     Dim sf As New StringFormat(StringFormatFlags.NoWrap)
     ' With formatting on, OnFormat fills DisplayString. With it off, the text is the item's
     ' ToString.
-    If Not FormattingEnabled Then objItems(e.Index).DisplayString = (objItems(e.Index)).ToString
+    If Not FormattingEnabled Then objItems(e.Index).DisplayString = objItems(e.Index).ToString
     Call ExtSupportModule.DrawImageAndText(e, objItems(e.Index), GetTextOffset(), ecbImageSize, ecbImagePadding, sf, ecbDisplayMode, ecbHighlightTextBrush, ecbHighlightBackgroundBrush, DesignMode)
     sf.Dispose()
-    objItems = Nothing
     Call MyBase.OnDrawItem(e)
   End Sub
 
@@ -476,9 +475,6 @@ Partial Public Class ExtComboBox
 
   Private ecbAlignText As Boolean = True
 
-  ' Drawing Mode
-  Private ecbDropDownClickCount As Integer = 0
-
   ' Drop-Down Properties
   Private ecbHorizontalScrollbar As Boolean = False
   ''' <summary>
@@ -566,7 +562,6 @@ Partial Public Class ExtComboBox
               ' to re-read its entries and reset SelectedItem.
               MyBase.DataSource = objItems.ToArray() ' reset datasource (with same BindingContext) to force control to re-read ListItems and reset SelectedItem
             End If
-            objItems = Nothing
             ecbSettingDisplayMember = False
             ' Reset the old selected item..
             If previousItem IsNot Nothing Then
@@ -655,7 +650,6 @@ Partial Public Class ExtComboBox
           MyBase.SelectedIndex = -1
         End If
       End If
-      objItems = Nothing
     End Set
   End Property
 
@@ -741,7 +735,6 @@ Partial Public Class ExtComboBox
         objItems.Clear()
         objItems.AddRange(ecbInitialListItems.ToArray())
       End If
-      objItems = Nothing
     End Set
   End Property
 
@@ -813,7 +806,6 @@ Partial Public Class ExtComboBox
       ' value leaves the selection unchanged.
       Dim idx As Integer = objItems.IndexOf(value)
       If idx > -1 Then MyBase.SelectedIndex = idx
-      objItems = Nothing
     End Set
   End Property
 
@@ -841,7 +833,6 @@ Partial Public Class ExtComboBox
           ' Rebinding to the sorted ItemInfo array keeps the sort while DataSource still reports
           ' the original source.
           MyBase.DataSource = objItems.ToArray() 'reset (with same BindingContext)
-          objItems = Nothing
         Finally
           If MyBase.DataSource Is Nothing AndAlso ecbDataSource IsNot Nothing Then ' reset if necessary
             ecbDataSource = Nothing
@@ -980,7 +971,6 @@ Partial Public Class ExtComboBox
       ' handle is created. Without the scrollbar the list's extent is cleared.
       If ecbHorizontalScrollbar AndAlso Me.IsHandleCreated Then
         Dim m As Integer = 0
-        Dim objItems As ObjectCollection = Items
         ' The test uses the given value; after clamping, -1 and anything lower both take the
         ' automatic branch.
         If value > -1 Then ' manual (given)
@@ -994,7 +984,6 @@ Partial Public Class ExtComboBox
             e.Graphics.Dispose()
           Next idx
         End If
-        objItems = Nothing
         ' The message goes to the combo box window, which passes the extent on to its list.
         SendMessage(Me.Handle, CB_SETHORIZONTALEXTENT, m, 0)
         Refresh() ' not sure this is always necessary
@@ -1463,7 +1452,6 @@ Partial Public Class ExtComboBox
     Dim desiredHeight As Integer = If(Me.DrawMode = DrawMode.UseFixedHeight, ecbItemHeight, -1)
     Call ExtSupportModule.MeasureImageAndText(e, objItems(e.Index), GetTextOffset(), ecbImageSize, ecbImagePadding, desiredHeight, sf, ecbDisplayMode)
     sf.Dispose()
-    objItems = Nothing
   End Sub
 
   ''' <summary>

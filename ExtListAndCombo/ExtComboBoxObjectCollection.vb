@@ -172,9 +172,8 @@ Partial Public Class ExtComboBox
     ''' for color, it is set to System.Color.Empty (same color as the foreground color of the combo box).</remarks>
     Public Overloads Function Add(ByVal Value As Object, Optional ByVal Image As Image = Nothing, Optional ByVal Font As Font = Nothing, Optional ByVal Color As Color = Nothing, Optional ByVal BackColor As Color = Nothing) As Integer
       ' A Color argument left out is Color.Empty, which draws in the combo box colours.
-      Dim item As ItemInfo = New ItemInfo(Value, Image, Font, Color, BackColor)
-      Dim retVal As Integer = Add(item)
-      Return retVal
+      Dim item As New ItemInfo(Value, Image, Font, Color, BackColor)
+      Return Add(item)
     End Function
 
 

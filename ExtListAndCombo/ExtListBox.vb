@@ -879,8 +879,7 @@ Public Class ExtListBox : Inherits ListBox
 
             'Create a new tuple from the item set and add the item
             Dim listitem As New ItemInfo(Value, Image, Font, Color, BackColor)
-            Dim result As Integer = Add(listitem)
-            Return result
+            Return Add(listitem)
         End Function
         Public Overloads Sub Insert(ByVal index As Integer, ByVal NewItem As ItemInfo)
             'Get the non-null parameters and insert the list item
@@ -902,8 +901,6 @@ Public Class ExtListBox : Inherits ListBox
         Public Overloads Sub AddRange(ByVal NewItems() As ItemInfo)
             'Add the indicated tuples to list item info (including image, font, color, and background color properties)
             If NewItems Is Nothing OrElse NewItems.Length = 0 Then Exit Sub
-
-            Dim newitemindex As Integer = Count
 
             'Create items and invoke the listbox AddRange method
             NewItems = GetNormalizedItemInfoList(elbExtListBox, NewItems)
@@ -1062,9 +1059,6 @@ Public Class ExtListBox : Inherits ListBox
                 'Check for valid input value
                 If SpacingBetweenColumns < 0 Then _
                     Throw New ArgumentException("Invalid spacing value!")
-
-                'Set spacing size 
-                SpacingBetweenColumns = SpacingBetweenColumns
 
                 'Get the current number of tabs if adjusting for a change 
                 'or set the number of tabs to 1 and the array size to 1 if determining tab widths "from scratch"

@@ -527,7 +527,7 @@ Module ExtSupportModule
 
 		If ItemInfo Is Nothing Then Return Nothing
 
-		With CType(ItemInfo, ItemInfo)
+		With ItemInfo
 			Dim ValueMember As String = GetValueMember(.ExtControl)
 
 			If String.IsNullOrEmpty(ValueMember) Then Return .Value

@@ -137,8 +137,7 @@ Class ItemTemplate
 	' Return a copy of the existing object
 	Friend Function Copy() As ItemTemplate
 		' Image and Font objects are shared with the copy, not duplicated.
-		Dim ret As New ItemTemplate(ittpExtControl, ittpValue, ittpImage, ittpFont, ittpColor, ittpBackColor)
-		Return ret
+		Return New ItemTemplate(ittpExtControl, ittpValue, ittpImage, ittpFont, ittpColor, ittpBackColor)
 	End Function
 
 	Friend Function ToItemInfo() As ItemInfo

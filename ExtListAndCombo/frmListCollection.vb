@@ -430,7 +430,6 @@ Friend Class frmListCollection
                         ' The item is replaced rather than changed in place so the list redraws it
                         ' with its new colors, font and height.
                         .RemoveAt(CurrentItemIndex)
-                        IsCollectionChanged = True
                         .Insert(CurrentItemIndex, CurrentIT.ToItemInfo)
                     End With
                     ' Undo and Redo pass True so the value they restore is not pushed onto the
