@@ -14,7 +14,7 @@ Public Class AppTests
     End Function
 
     <Fact>
-    Public Sub J1_StartShowsTheColouredColumnListAndOneComboItemPerFontStyle()
+    Public Sub StartShowsTheColouredColumnListAndOneComboItemPerFontStyle()
         Using Form As New frmTest
             Form.Show()
             Application.DoEvents()
@@ -39,7 +39,7 @@ Public Class AppTests
     End Sub
 
     <Fact>
-    Public Sub J2_TheCustomDropDownButtonIsPutOnTheButtonAndPreviewed()
+    Public Sub TheCustomDropDownButtonIsPutOnTheButtonAndPreviewed()
         Using Form As New frmTest
             Form.Show()
             Application.DoEvents()
@@ -58,7 +58,7 @@ Public Class AppTests
     End Sub
 
     <Fact>
-    Public Sub J3_TheComboBoxTipNamesTheSelectedItemAndHidesOnLeaving()
+    Public Sub TheComboBoxTipNamesTheSelectedItemAndHidesOnLeaving()
         Using Form As New frmTest
             Form.Show()
             Application.DoEvents()
@@ -72,7 +72,7 @@ Public Class AppTests
     End Sub
 
     <Fact>
-    Public Sub J4_MovingOverTheOpenListShowsItsMouseStatus()
+    Public Sub MovingOverTheOpenListShowsItsMouseStatus()
         Using Form As New frmTest
             Form.Show()
             Application.DoEvents()
@@ -88,7 +88,7 @@ Public Class AppTests
     End Sub
 
     <Fact>
-    Public Sub J5_TheListBoxTipShowsTheCaretIndex()
+    Public Sub TheListBoxTipShowsTheCaretIndex()
         Using Form As New frmTest
             Form.Show()
             Application.DoEvents()

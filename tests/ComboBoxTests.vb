@@ -1,7 +1,7 @@
 Public Class ComboBoxTests
 
     <Fact>
-    Public Sub L7_TheComboBoxKnowsItsButtonAndItsSimpleList()
+    Public Sub TheComboBoxKnowsItsButtonAndItsSimpleList()
         Dim ecb As New ExtComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
         Using ShowOnForm(ecb)
             Assert.True(ecb.IsHandleCreated)

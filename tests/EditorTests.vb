@@ -1,7 +1,7 @@
 Imports System.Windows.Forms.Design
 
 ''' <summary>
-''' L9: ExtListEditor.EditValue as a designer calls it, its dialog worked through its own buttons,
+''' ExtListEditor.EditValue as a designer calls it, its dialog worked through its own buttons,
 ''' menu items and property grid.
 ''' </summary>
 Public Class EditorTests
@@ -56,7 +56,7 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub L9_TheDialogEditsTheItemsAndOkReturnsThemAsANewCollection()
+    Public Sub TheDialogEditsTheItemsAndOkReturnsThemAsANewCollection()
         Dim Target As New ExtListBox With {.Name = "Target", .ForeColor = Color.Navy}
         Using ShowOnForm(Target)
             Target.InitialListItems = New ItemInfoCollection(Target, New ItemInfo() {New ItemInfo("one"), New ItemInfo("two")})
@@ -120,7 +120,7 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub L9_CancelAndAnUnchangedOkReturnTheCollectionPassedInAndOthersAreRefused()
+    Public Sub CancelAndAnUnchangedOkReturnTheCollectionPassedInAndOthersAreRefused()
         Dim Target As New ExtComboBox
         Using ShowOnForm(Target)
             Dim Original As New ItemInfoCollection(Target, New ItemInfo() {New ItemInfo("one")})

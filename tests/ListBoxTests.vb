@@ -25,7 +25,7 @@ Public Class ListBoxTests
     End Class
 
     <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
-    Public Sub L1_ItemsCarryTheirOwnLookWithDefaultsFromTheControl(ByVal Kind As Type)
+    Public Sub ItemsCarryTheirOwnLookWithDefaultsFromTheControl(ByVal Kind As Type)
         Dim elb As Object = Activator.CreateInstance(Kind)
         elb.ForeColor = Color.Navy
         elb.BackColor = Color.Ivory
@@ -77,7 +77,7 @@ Public Class ListBoxTests
     End Sub
 
     <Fact>
-    Public Sub L2_ItemsAreDrawnAndMeasuredWithTheirImagesAndColours()
+    Public Sub ItemsAreDrawnAndMeasuredWithTheirImagesAndColours()
         Dim elb As New ExtListBox With {.BorderStyle = BorderStyle.None, .Size = New Size(200, 100), _
             .DrawMode = DrawMode.UseFixedHeight, .ItemHeight = 20, .ImageSize = New Size(10, 10), _
             .ImagePadding = New Padding(2), .HighlightBackColor = Color.Blue, .HighlightTextColor = Color.White}
@@ -105,7 +105,7 @@ Public Class ListBoxTests
         End Using
     End Sub
     <Fact>
-    Public Sub L3_ColumnsAreAlignedAndTheListScrollsToItsWidestItem()
+    Public Sub ColumnsAreAlignedAndTheListScrollsToItsWidestItem()
         Dim elb As New ExtListBox With {.UseCustomTabOffsets = True, .HorizontalScrollbar = True, .Size = New Size(120, 80)}
         Using ShowOnForm(elb)
             elb.Items.Add("a" & vbTab & "bb" & vbTab & "ccc")
@@ -146,7 +146,7 @@ Public Class ListBoxTests
     End Sub
 
     <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
-    Public Sub L4_DataBindingWithMembersSelectedValueAndSorting(ByVal Kind As Type)
+    Public Sub DataBindingWithMembersSelectedValueAndSorting(ByVal Kind As Type)
         Dim elb As Object = Activator.CreateInstance(Kind)
         Dim People As New List(Of Person) From {New Person("Carol", 3), New Person("Alice", 1), New Person("Bob", 2)}
         Using ShowOnForm(elb)
@@ -215,7 +215,7 @@ Public Class ListBoxTests
     End Sub
 
     <Theory, InlineData(GetType(ExtListBox)), InlineData(GetType(ExtComboBox))>
-    Public Sub L5_SearchFindsPrefixesExactTextAndInsertionPoints(ByVal Kind As Type)
+    Public Sub SearchFindsPrefixesExactTextAndInsertionPoints(ByVal Kind As Type)
         Dim elb As Object = Activator.CreateInstance(Kind)
         Using ShowOnForm(elb)
             elb.Items.AddRange(New Object() {"apple", "Banana", "cherry", "cherry pie"})
@@ -239,7 +239,7 @@ Public Class ListBoxTests
     End Sub
 
     <Fact>
-    Public Sub L8_InitialListItemsFillTheListAndAreRefusedOnceItIsFilled()
+    Public Sub InitialListItemsFillTheListAndAreRefusedOnceItIsFilled()
         Dim Other As New ExtListBox With {.ForeColor = Color.Red}
         Dim Designed As New ItemInfoCollection(Other, New ItemInfo() {New ItemInfo("x"), New ItemInfo("y", Nothing, Nothing, Color.Blue)})
         Dim elb As New ExtListBox With {.ForeColor = Color.Green}
@@ -259,7 +259,7 @@ Public Class ListBoxTests
         End Using
     End Sub
     <Fact>
-    Public Sub L6_SelectionCollectionsAndTheCaretOfAMultiSelectList()
+    Public Sub SelectionCollectionsAndTheCaretOfAMultiSelectList()
         Dim elb As New ExtListBox With {.SelectionMode = SelectionMode.MultiExtended}
         Dim Changes As Integer = 0
         AddHandler elb.CaretIndexChanged, Sub() Changes += 1
