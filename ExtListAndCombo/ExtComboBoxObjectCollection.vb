@@ -12,7 +12,7 @@ Partial Public Class ExtComboBox
   Public Class ObjectCollection
     Inherits System.Windows.Forms.ComboBox.ObjectCollection
 
-#Region "ECB ObjectCollection Members/Properies"
+#Region "ECB ObjectCollection Members/Properties"
 
     Private ReadOnly ecbExtComboBox As ExtComboBox
 

@@ -32,7 +32,7 @@ Public Class ExtListBox : Inherits ListBox
         SetImageInfo(elbItemHeight, elbImageSize, elbImagePadding)
     End Sub
 #End Region
-#Region "Overriden base properties"
+#Region "Overridden base properties"
     <Description("Indicates the property to display for the items in this control."), Category("Data"), _
         TypeConverter("System.Windows.Forms.Design.DataMemberFieldConverter, System.Design, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")> _
     Public Shadows Property DisplayMember() As String
